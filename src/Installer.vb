@@ -29,6 +29,8 @@ Public Class Installer
           objNewAppPool = _
           objAppPools.Children.Add(strAppPoolName, "IIsApplicationPool")
           objNewAppPool.CommitChanges()
+          objNewAppPool.Dispose()
+          objAppPools.Dispose()
         End If
       Else
         Throw New Exception("Application pools can only be created in the */W3SVC/AppPools node.")
@@ -49,22 +51,23 @@ Public Class Installer
     'An example of strMetabasePath would be:
     'IIS://LOCALHOST/W3SVC/1/Root/MyVDir
     Try
-      Dim objVDir As DirectoryEntry
-      objVDir = New DirectoryEntry(strMetabasePath)
-      Dim strClass As String
-      strClass = objVDir.SchemaClassName.ToString
-      ' Only ADSI objects whose schema class name ends in "VirtualDir" are accepted.
-      If strClass.EndsWith("VirtualDir") Then
-        Dim oParams(2) As Object
-        oParams(0) = 0
-        oParams(1) = strAppPoolName
-        oParams(2) = True
-        '0 out of process, 1 ASP.Net inside of IIS 4/5 - in process, 2 high isolation, own process
-        objVDir.Invoke("AppCreate3", oParams)
-        objVDir.Properties("AppIsolated")(0) = "2"
-      Else
-        Throw New Exception("Only virtual directories can be assigned to application pools")
-      End If
+      Using objVDir As New DirectoryEntry(strMetabasePath)
+        Dim strClass As String
+        strClass = objVDir.SchemaClassName.ToString
+        ' Only ADSI objects whose schema class name ends in "VirtualDir" are accepted.
+        If strClass.EndsWith("VirtualDir") Then
+          Dim oParams(2) As Object
+          oParams(0) = 0
+          oParams(1) = strAppPoolName
+          oParams(2) = True
+          '0 out of process, 1 ASP.Net inside of IIS 4/5 - in process, 2 high isolation, own process
+          objVDir.Invoke("AppCreate3", oParams)
+          objVDir.Properties("AppIsolated")(0) = "2"
+          objVDir.CommitChanges()
+        Else
+          Throw New Exception("Only virtual directories can be assigned to application pools")
+        End If
+      End Using
     Catch Ex As Exception
       Throw New Exception("Failed in AssignVDirToAppPool with the following exception: " & Ex.Message)
     End Try

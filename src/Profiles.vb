@@ -60,7 +60,7 @@ Public Class Profiles
                 Dim isEncyryptionTime = (guidList.Find(Function(x) Common.StringsEqual(x, schemeGUID)) Is Nothing)
                 If isEncryptedParamsSet Then
                     If isEncyryptionTime Then
-                        Dim paramsEncrypted As String = CStr(params(fieldnameEnc))
+                        Dim paramsEncrypted As String = Convert.ToString(params(fieldnameEnc))
                         ' A stored encrypted value wins over the plain column. Only plain text
                         ' that has no encrypted copy is queued for encryption, and an empty plain
                         ' value is never queued.

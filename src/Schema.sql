@@ -8,5 +8,5 @@ CREATE TABLE ninja_params (
     ParamsType INTEGER,
     Active INTEGER,
     params TEXT NOT NULL DEFAULT '',
-    params_enc TEXT NOT NULL DEFAULT ''
+    params_enc TEXT
 );

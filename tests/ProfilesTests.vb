@@ -10,7 +10,7 @@ Public Class ProfilesTests
         NewDatabase()
         AddScheme("s1")
         AddParams("p0", "s1", 9, 0, "A=inactive")
-        AddParams("p1", "s1", 9, 1, "A=1")
+        AddParams("p1", "s1", 9, 1, "A=1", Nothing)
         AddParams("g0", "s1", 0, 0, "G=inactive")
         AddParams("g1", "s1", 0, 1, "G=1")
 
