@@ -40,8 +40,8 @@ Public Class Profiles
             Dim paramsGroupStr = ""
             ' Only the first matching row of each type is used, and further active rows are
             ' ignored. A scheme with no match gets an empty string.
-            Dim drParams = dtParams.Select($"Active=1 AND SchemeGUID='{schemeGUID}' AND ParamsType={9}")
-            Dim drParamsGroup = dtParams.Select($"Active=1 AND SchemeGUID='{schemeGUID}' AND ParamsType={0}")
+            Dim drParams = dtParams.Select($"Active=1 AND SchemeGUID='{schemeGUID}' AND ParamsType=9")
+            Dim drParamsGroup = dtParams.Select($"Active=1 AND SchemeGUID='{schemeGUID}' AND ParamsType=0")
 
             Dim params As DataRow = Nothing
             Dim paramsGroup As DataRow = Nothing
@@ -57,9 +57,9 @@ Public Class Profiles
             If params IsNot Nothing Then
                 paramsStr = CStr(params(fieldname))
                 ' True when schemeGUID is not in guidList.
-                Dim isEncyryptionTime = (guidList.Find(Function(x) Common.StringsEqual(x, schemeGUID)) Is Nothing)
+                Dim isEncryptionTime = (guidList.Find(Function(x) Common.StringsEqual(x, schemeGUID)) Is Nothing)
                 If isEncryptedParamsSet Then
-                    If isEncyryptionTime Then
+                    If isEncryptionTime Then
                         Dim paramsEncrypted As String = Convert.ToString(params(fieldnameEnc))
                         ' A stored encrypted value wins over the plain column. Only plain text
                         ' that has no encrypted copy is queued for encryption, and an empty plain
@@ -110,10 +110,8 @@ Public Class Profiles
     ''' </summary>
     Public Shared Function GetProfile(schemeGUID As String) As AutoprovLibs.v2.Structures.AutoprovProfile
         Dim isReloaded As Boolean = False
-        Dim context As System.Web.HttpApplicationState
         Dim profile As AutoprovLibs.v2.Structures.AutoprovProfile
         Do
-            context = System.Web.HttpContext.Current.Application
             profile = Nothing
             Dim _myProfiles As List(Of AutoprovLibs.v2.Structures.AutoprovProfile) = CType( _
                 Application.GetApplicationGlobalVariable("AppVarName_Profiles"), _
