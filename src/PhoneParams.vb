@@ -44,8 +44,7 @@ Public Class PhoneParams
 	End Class
 
 	Public Shared Function GetDbAprParams(params01 As String, params02 As String, params03 As String) As List(Of AprParam)
-		Dim aprParams = MergeParams(params01, params02, params03)
-		Return aprParams
+		Return MergeParams(params01, params02, params03)
 	End Function
 
 	''' <summary>
@@ -64,8 +63,7 @@ Public Class PhoneParams
 		If drParams03 IsNot Nothing Then
 			params03 = CStr(drParams03("params"))
 		End If
-		Dim aprParams = MergeParams(params01, params02, params03)
-		Return aprParams
+		Return MergeParams(params01, params02, params03)
 	End Function
 
 	Public Shared Function StringToAprParams(strParams As String, Optional isGroupParams As Boolean = False) As List(Of AprParam)
@@ -89,8 +87,7 @@ Public Class PhoneParams
 		Dim aprParams01 = StringToAprParams(params01) 'basic params for all customers
 		Dim aprParams02 = StringToAprParams(params02) 'preset params per brand and customer
 		Dim aprParams03 = StringToAprParams(params03, True)
-		Dim aprParams = MergeParams(aprParams01, aprParams02, aprParams03)
-		Return aprParams
+		Return MergeParams(aprParams01, aprParams02, aprParams03)
 	End Function
 
 	''' <summary>
